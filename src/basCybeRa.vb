@@ -482,10 +482,9 @@ DumpToXMLError:
                                 arrDocLibs(iCountDocLib).WebHost = oSPSite.Url
                                 iCountDocLib = iCountDocLib + 1
                             Next
-                            ' Stops at the first in-scope site collection of this web application
-                            ' only, and the remaining web applications are still scanned. With an
-                            ' empty root URL this means one site collection per web application.
-                            Exit For
+                            ' A given root URL matches one site collection, so the search of this
+                            ' web application stops there; an empty root URL takes them all.
+                            If strRooturl <> "" Then Exit For
                         End If
 
                     Next
@@ -583,10 +582,8 @@ ConvertHTTPtoUNCError:
         Do
             bContinue = False
             For iCount = 1 To Len(strStringX)
-                ' A match is replaced only when at least three characters follow it, because
-                ' iCount + length + 1 must stay below the string length. With "%20", "a%20bcd"
-                ' becomes "a bcd" but "a%20bc" is returned unchanged.
-                If iCount + Len(strCharsToReplace) + 1 < Len(strStringX) Then
+                ' A match may end on the last character of the string.
+                If iCount + Len(strCharsToReplace) - 1 <= Len(strStringX) Then
                     If Mid(strStringX, iCount, Len(strCharsToReplace)) = strCharsToReplace Then
                         bContinue = True
                         strFront = Mid(strStringX, 1, iCount - 1)

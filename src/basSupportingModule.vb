@@ -74,13 +74,39 @@ Bye:
     End Function
 
     Public Function ReWriteArrayToHTML(strarray As Array, strfileName As String) As Boolean
+        On Error GoTo bye
+        Dim i As Integer = 0
 
+        Dim settings As New System.Xml.XmlWriterSettings()
+        settings.Indent = True
+        settings.OmitXmlDeclaration = True
+
+        Using w As System.Xml.XmlWriter = System.Xml.XmlWriter.Create(strfileName, settings)
+
+            ' One paragraph per item; the writer escapes the text.
+            w.WriteStartElement("html")
+            w.WriteStartElement("body")
+            For i = 0 To UBound(strarray)
+                w.WriteElementString("p", strarray(i))
+            Next i
+            w.WriteEndElement()
+            w.WriteEndElement()
+            w.Flush()
+
+        End Using
+
+        Return True
+
+Bye:
+        WriteToScreen("Error has occurred " & Trim(Str(Err.Number)) & " " & Err.Description & " in module ReWriteArrayToHTML", "FAILURE - ERROR")
+        If WriteOutTheArraytoConsole(aStrLogArr, "GarvoNor.Log") = True Then
+            Console.WriteLine("Log Written - Check it as there was an error!")
+        End If
     End Function
     Public Function CharReplicate(strChar As String, iReplicate As Integer)
         Dim i As Integer = 0
         Dim strReplicated As String = ""
-        ' The loop runs iReplicate + 1 times, so ("-", 3) gives "----".
-        For i = 0 To iReplicate
+        For i = 1 To iReplicate
             strReplicated = strReplicated & strChar
         Next i
         Return strReplicated
