@@ -200,17 +200,17 @@ GetDirectoryListingError:
                 End If
 
                 iValue = CInt(File.CheckOutType)
-                If iValue = 0 Then strFL = "NONE"
-                If iValue = 2 Then strFL = "LONG TERM"
+                If iValue = 2 Then strFL = "NONE"
+                If iValue = 0 Then strFL = "LONG TERM"
                 If iValue = 1 Then strFL = "LONG TERM OFFLINE"
                 If iValue = 3 Then strFL = "SHORT TERM"
                 arrFiles(iFilePointer).FileCheckOutStatus = strFL
 
                 strCheckedOut = ""
-                ' Only short-term checkouts fill the checked-out fields. For other files those
+                ' Only checked-out files fill the checked-out fields. For other files those
                 ' fields keep their ReDim defaults: Nothing for strings and Date's default value
                 ' for dates.
-                If iValue = 3 Then 'the document has been checkin out short term - so update the key information
+                If iValue <> 2 Then 'the document has been checked out - so update the key information
                     arrFiles(iFilePointer).FileCheckedOutBy = File.CheckedOutByUser.Name.ToString
                     arrFiles(iFilePointer).FileCheckedOutDate = File.CheckedOutDate
                     arrFiles(iFilePointer).FileCheckInComment = File.CheckInComment
@@ -484,8 +484,12 @@ DumpToXMLError:
                             Next
                             ' A given root URL matches one site collection, so the search of this
                             ' web application stops there; an empty root URL takes them all.
-                            If strRooturl <> "" Then Exit For
+                            If strRooturl <> "" Then
+                                oSPSite.Dispose()
+                                Exit For
+                            End If
                         End If
+                        oSPSite.Dispose()
 
                     Next
 
@@ -535,7 +539,7 @@ OpenOneSharepointSiteError:
         Dim iColon As Integer = 0
         Dim strTemp As String
 
-        strTemp = LCase(Mid(strDocLib, 8, Len(strDocLib)))
+        strTemp = LCase(Mid(strDocLib, InStr(strDocLib, "//") + 2, Len(strDocLib)))
         ' The tail is cut only when the text contains "/forms/" and its last five characters are
         ' ".aspx". The cut keeps the slash before "forms", so the path ends in a separator.
         If InStr(strTemp, "/forms/") > 0 And Mid(strTemp, Len(strTemp) - 4, 5) = ".aspx" Then

@@ -1,7 +1,7 @@
 ' Stand-in for the SharePoint server (Microsoft.SharePoint): serves the site collections, webs, document
 ' libraries, folders and files of the farm file that the environment variable SPFARM_FILE names.
 ' Each member reads the XML attribute of its own name; an absent one gives Nothing, 0, Guid.Empty or
-' the default date.
+' the default date, but CheckOutType, which is named (Online, Offline or None), gives None.
 
 Namespace Microsoft.SharePoint
 
@@ -33,10 +33,9 @@ Namespace Microsoft.SharePoint
     End Enum
 
     Public Enum SPCheckOutType
-        None = 0
-        LongTermOffline = 1
-        LongTerm = 2
-        ShortTerm = 3
+        Online = 0
+        Offline = 1
+        None = 2
     End Enum
 
     Public Class SPSite
@@ -191,7 +190,7 @@ Namespace Microsoft.SharePoint
             Name = xFile.@Name
             Length = CLng(Val(xFile.@Length))
             Author = ToUser(xFile.@Author)
-            CheckOutType = CType(CInt(Val(xFile.@CheckOutType)), SPCheckOutType)
+            CheckOutType = If(xFile.@CheckOutType Is Nothing, SPCheckOutType.None, [Enum].Parse(Of SPCheckOutType)(xFile.@CheckOutType))
             CheckedOutByUser = ToUser(xFile.@CheckedOutByUser)
             CheckedOutDate = ToDate(xFile.@CheckedOutDate)
             CheckInComment = xFile.@CheckInComment

@@ -35,7 +35,7 @@ Public Class JobTests
         Assert.StartsWith("Name: report.doc; Size: 2048; Valid: YES; Folder: Shared Documents; Folder Parent: ; Author: Alice", arrLines(1))
         Assert.Contains("CHECK FILE DATA: CheckedOut: Carol; ", arrLines(1))
         Assert.Contains("; Comment: draft; ", arrLines(1))
-        Assert.EndsWith("; CheckOutStatus: SHORT TERM", arrLines(1))
+        Assert.EndsWith("; CheckOutStatus: LONG TERM", arrLines(1))
         Assert.StartsWith("Name: budget.v2.xls; Size: 10; Valid: NO; Folder: Shared Documents; Folder Parent: ; Author: [NOT SET]", arrLines(2))
         Assert.DoesNotContain("CHECK FILE DATA", arrLines(2))
         Assert.StartsWith("Name: old#1.doc; Size: 5; Valid: NO; Folder: Archive; Folder Parent: Shared Documents;", arrLines(3))

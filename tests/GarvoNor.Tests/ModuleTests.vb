@@ -11,6 +11,7 @@ Public Class ModuleTests
     Public Sub ConvertHTTPtoUNCTurnsAUrlIntoASharePath()
         Assert.Equal("\\server\team a\", ConvertHTTPtoUNC("http://server/team%20a/"))
         Assert.Equal("\\server\docs\", ConvertHTTPtoUNC("http://server/Docs/Forms/AllItems.aspx"))
+        Assert.Equal("\\server\docs\", ConvertHTTPtoUNC("https://server/docs/"))
     End Sub
 
     <Fact>

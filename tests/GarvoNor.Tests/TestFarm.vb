@@ -11,7 +11,7 @@ Friend Module TestFarm
                 <WebApplication>
                     <Site Url="http://intranet/sites/hr">
                         <Library Title="Shared Documents" EmailAlias="hrdocs" Author="CORP\alice" Created="2024-01-05">
-                            <File Name="report.doc" Length="2048" Author="Alice" CheckOutType="3" CheckedOutByUser="Carol" CheckInComment="draft"/>
+                            <File Name="report.doc" Length="2048" Author="Alice" CheckOutType="Online" CheckedOutByUser="Carol" CheckInComment="draft"/>
                             <File Name="budget.v2.xls" Length="10"/>
                             <File Name="AllItems.aspx"/>
                             <File Name="Template.DOC"/>
