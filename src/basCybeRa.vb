@@ -199,10 +199,10 @@ GetDirectoryListingError:
                     arrFiles(iFilePointer).FileAuthor = "N/A"
                 End If
 
-                iValue = CInt(File.CheckOutType)
-                If iValue = 2 Then strFL = "NONE"
-                If iValue = 0 Then strFL = "LONG TERM"
-                If iValue = 1 Then strFL = "LONG TERM OFFLINE"
+                iValue = File.CheckOutType
+                If iValue = SPFile.SPCheckOutType.None Then strFL = "NONE"
+                If iValue = SPFile.SPCheckOutType.Online Then strFL = "LONG TERM"
+                If iValue = SPFile.SPCheckOutType.Offline Then strFL = "LONG TERM OFFLINE"
                 If iValue = 3 Then strFL = "SHORT TERM"
                 arrFiles(iFilePointer).FileCheckOutStatus = strFL
 
@@ -210,7 +210,7 @@ GetDirectoryListingError:
                 ' Only checked-out files fill the checked-out fields. For other files those
                 ' fields keep their ReDim defaults: Nothing for strings and Date's default value
                 ' for dates.
-                If iValue <> 2 Then 'the document has been checked out - so update the key information
+                If iValue <> SPFile.SPCheckOutType.None Then 'the document has been checked out - so update the key information
                     arrFiles(iFilePointer).FileCheckedOutBy = File.CheckedOutByUser.Name.ToString
                     arrFiles(iFilePointer).FileCheckedOutDate = File.CheckedOutDate
                     arrFiles(iFilePointer).FileCheckInComment = File.CheckInComment

@@ -32,12 +32,6 @@ Namespace Microsoft.SharePoint
         DocumentLibrary = 1
     End Enum
 
-    Public Enum SPCheckOutType
-        Online = 0
-        Offline = 1
-        None = 2
-    End Enum
-
     Public Class SPSite
         Public ReadOnly Property Url As String
         Public ReadOnly Property RootWeb As SPWeb
@@ -185,6 +179,12 @@ Namespace Microsoft.SharePoint
         Public ReadOnly Property Title As String
         Public ReadOnly Property URL As String
         Public ReadOnly Property UniqueId As Guid
+
+        Public Enum SPCheckOutType
+            Online = 0
+            Offline = 1
+            None = 2
+        End Enum
 
         Friend Sub New(xFile As XElement, strFolderUrl As String)
             Name = xFile.@Name
