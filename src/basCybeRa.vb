@@ -102,11 +102,9 @@ Module basCybeRa
  
         Dim oSite As New SPSite(strURL)
         Dim objWeb As SPWeb = oSite.OpenWeb
-        Dim objFiles As Microsoft.SharePoint.SPFileCollection
         Dim objFolder As Microsoft.SharePoint.SPFolder
         Dim mgdList As SPList
 
-        objFiles = objWeb.Folders(strDocLib).Files
         objFolder = objWeb.Folders(strDocLib)
 
         mgdList = objWeb.GetList(strDocLib)
@@ -162,7 +160,6 @@ GetDirectoryListingError:
         Dim SubFolder As Object
         Dim strSite As String = ""
         Dim strLine As String
-        Dim i As Long = 0
         Dim iValue As Integer = 0
         Dim strCheckedOut As String
         Dim strFL As String
@@ -211,7 +208,7 @@ GetDirectoryListingError:
                 ' fields keep their ReDim defaults: Nothing for strings and Date's default value
                 ' for dates.
                 If iValue <> SPFile.SPCheckOutType.None Then 'the document has been checked out - so update the key information
-                    arrFiles(iFilePointer).FileCheckedOutBy = File.CheckedOutByUser.Name.ToString
+                    arrFiles(iFilePointer).FileCheckedOutBy = File.CheckedOutByUser.Name
                     arrFiles(iFilePointer).FileCheckedOutDate = File.CheckedOutDate
                     arrFiles(iFilePointer).FileCheckInComment = File.CheckInComment
                     strCheckedOut = "YES"
@@ -230,7 +227,7 @@ GetDirectoryListingError:
                 If File.Title Is Nothing Then
                     arrFiles(iFilePointer).FileTitle = "[NOT SET]"
                 Else
-                    arrFiles(iFilePointer).FileTitle = File.Title.ToString
+                    arrFiles(iFilePointer).FileTitle = File.Title
                 End If
 
                 arrFiles(iFilePointer).FileURL = File.URL
@@ -264,8 +261,6 @@ GetDirectoryListingError:
 
 
             End If
-
-            i = i + 1
         Next
 
 
@@ -536,7 +531,6 @@ OpenOneSharepointSiteError:
     Public Function ConvertHTTPtoUNC(strDocLib As String) As String
         On Error GoTo ConvertHTTPtoUNCError  'Set error handling on
         Dim i As Integer = 0
-        Dim iColon As Integer = 0
         Dim strTemp As String
 
         strTemp = LCase(Mid(strDocLib, InStr(strDocLib, "//") + 2, Len(strDocLib)))
@@ -549,12 +543,8 @@ OpenOneSharepointSiteError:
         For i = 1 To Len(strTemp)
             If Mid(strTemp, i, 1) = "/" Then
                 Mid(strTemp, i, 1) = "\"
-                iColon = i
             End If
         Next i
-
-        If iColon < Len(strTemp) Then
-        End If
 
         strTemp = ConvCharInString("%20", " ", strTemp) 'convert any %20 characters to the Unicode space character
         strTemp = "\\" & strTemp

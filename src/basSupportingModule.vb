@@ -43,7 +43,6 @@ Bye:
     End Sub
     Public Function ReWriteArrayToXML(strXMLTitle As String, strFileName As String) As Boolean
         On Error GoTo bye
-        Dim i As Integer = 0
 
         Dim settings As New System.Xml.XmlWriterSettings()
         settings.Indent = True
