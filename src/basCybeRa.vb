@@ -158,7 +158,7 @@ GetDirectoryListingError:
     Public Sub TraverseFolder(ByVal Folder As SPFolder, ByVal iFileCount As Long)
         Dim File As SPFile
         Dim SubFolder As Object
-        Dim strSite As String = ""
+        Dim strFileName As String = ""
         Dim strLine As String
         Dim iValue As Integer = 0
         Dim strCheckedOut As String
@@ -167,10 +167,10 @@ GetDirectoryListingError:
         On Error GoTo TraverseFolderError
         For Each File In Folder.Files
             strFL = ""
-            strSite = File.Name
+            strFileName = File.Name
             ' Names ending in ASPX, which includes AllItems.aspx, and a name of template.doc in
             ' any case are skipped: they are not recorded, counted or reported.
-            If UCase(Right(strSite, 4)) <> "ASPX" And InStr(UCase(strSite), "ALLITEMS.ASPX") = 0 And LCase(strSite) <> "template.doc" Then
+            If UCase(Right(strFileName, 4)) <> "ASPX" And InStr(UCase(strFileName), "ALLITEMS.ASPX") = 0 And LCase(strFileName) <> "template.doc" Then
 
                 ' arrFiles grows by one entry per recorded file, and iFilePointer always equals
                 ' the number recorded so far. Both are module-level and are not reset here, so
@@ -393,7 +393,7 @@ TraverseFolderError:
             ' skipped.
             For iValue = 0 To UBound(arrFiles)
                 If arrFiles(iValue).Filename <> "" Then
-                    WriteQuote(writer, arrFiles(iValue).Filename, arrFiles(iValue).FileSize, IIf(arrFiles(iValue).FileValid, "FILE VALID", "FILE NOT VALID"))
+                    WriteFileElement(writer, arrFiles(iValue).Filename, arrFiles(iValue).FileSize, IIf(arrFiles(iValue).FileValid, "FILE VALID", "FILE NOT VALID"))
                 End If
             Next
             writer.WriteEndElement()
@@ -410,7 +410,7 @@ DumpToXMLError:
         If WriteOutTheArraytoConsole(lstSharepointSites.aStrLogArr, "GarvoNor.Log") Then Console.WriteLine("Log Written - Check it as there was an error!")
     End Function
 
-    Public Sub WriteQuote(ByVal writer As XmlWriter, strFilename As String, ifilesize As Integer, strValid As String)
+    Public Sub WriteFileElement(ByVal writer As XmlWriter, strFilename As String, ifilesize As Integer, strValid As String)
         writer.WriteStartElement("File")
         writer.WriteElementString("File_Name", strFilename)
         writer.WriteElementString("FileSize_kb", XmlConvert.ToString(ifilesize))
@@ -430,12 +430,12 @@ DumpToXMLError:
 
         Dim farm As SPFarm = SPFarm.Local
         Dim service As SPService
-        Dim oidList As SPListCollection
-        Dim webAppList As SPWebApplication
+        Dim oDocLibList As SPListCollection
+        Dim webApp As SPWebApplication
         Dim wa As SPWebApplicationCollection
         Dim wsvc As SPWebService
         Dim oSPSite As Microsoft.SharePoint.SPSite
-        Dim UrlColl As Microsoft.SharePoint.Administration.SPSiteCollection
+        Dim siteColl As Microsoft.SharePoint.Administration.SPSiteCollection
 
         ' Both arrays are rebuilt on every call. If no site collection is in scope, they stay
         ' Nothing.
@@ -446,10 +446,10 @@ DumpToXMLError:
             If TypeOf service Is Microsoft.SharePoint.Administration.SPWebService Then ' just get all the sites and document libraries
                 wsvc = CType(service, Microsoft.SharePoint.Administration.SPWebService)
                 wa = wsvc.WebApplications
-                For Each webAppList In wa
+                For Each webApp In wa
 
-                    UrlColl = webAppList.Sites
-                    For Each oSPSite In UrlColl 'for each of the list of sites in the Web Application
+                    siteColl = webApp.Sites
+                    For Each oSPSite In siteColl 'for each of the list of sites in the Web Application
 
                         bIsWebInScope = False
                         ' An empty root URL takes every site collection. Otherwise the URL must
@@ -468,12 +468,12 @@ DumpToXMLError:
 
                             ' Only the libraries of the root web are listed, not those of its
                             ' subwebs.
-                            oidList = oSPSite.RootWeb.GetListsOfType(SPBaseType.DocumentLibrary)
-                            iTotalDocLib = oidList.Count
+                            oDocLibList = oSPSite.RootWeb.GetListsOfType(SPBaseType.DocumentLibrary)
+                            iTotalDocLib = oDocLibList.Count
 
                             For i = 0 To iTotalDocLib - 1
                                 ReDim Preserve arrDocLibs(iCountDocLib)
-                                arrDocLibs(iCountDocLib).DocLibraryTitle = oidList(i).Title
+                                arrDocLibs(iCountDocLib).DocLibraryTitle = oDocLibList(i).Title
                                 arrDocLibs(iCountDocLib).WebHost = oSPSite.Url
                                 iCountDocLib = iCountDocLib + 1
                             Next

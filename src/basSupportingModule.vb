@@ -32,7 +32,7 @@ Bye:
         Console.WriteLine("Error has occurred " & Err.Description & " in module WriteOutTheArraytoConsole")
     End Function
 
-    Public Sub WriteQuote(writer As System.Xml.XmlWriter, _
+    Public Sub WriteFileElement(writer As System.Xml.XmlWriter, _
                            strFilename As String, ifilesize As Integer, _
                            strValid As String)
         writer.WriteStartElement("File")
@@ -118,32 +118,32 @@ Bye:
     Public Function SavePickList(ByRef strFname As String, ByRef strArrayToWrite() As String) As Short
         On Error GoTo Bye
         Dim i As Integer = 0
-        Dim MyShort As Short
-        Dim MyLong As Short
+        Dim iFileNumber As Short
+        Dim iResult As Short
 
         ' Get Next free file handle.
-        MyShort = FreeFile()
+        iFileNumber = FreeFile()
         If FileExists(strFname) = True Then Kill(strFname)
         ' Create or open file for Input/Output.
-        FileOpen(MyShort, strFname, OpenMode.Output)
+        FileOpen(iFileNumber, strFname, OpenMode.Output)
         ' Write line Input to sequential file.
 
-        MyLong = -1
+        iResult = -1
 
         For i = 0 To UBound(strArrayToWrite)
-            PrintLine(MyShort, strArrayToWrite(i))
+            PrintLine(iFileNumber, strArrayToWrite(i))
         Next i
 
         ' Close file.
-        FileClose(MyShort)
+        FileClose(iFileNumber)
 
 [Exit]:
-        Return MyLong
+        Return iResult
 
 Bye:
-        ' MyLong is only -1 once the file is open, so an error before opening skips FileClose.
-        If MyLong <> 0 Then FileClose(MyShort)
-        MyLong = 0
+        ' iResult is only -1 once the file is open, so an error before opening skips FileClose.
+        If iResult <> 0 Then FileClose(iFileNumber)
+        iResult = 0
         GoTo [Exit]
     End Function
 
